@@ -191,6 +191,7 @@ Public Class A_ReportDownload
                 downDesFile = JC_RUNFOLDER & "\UPDATE\" & downFOLDER & "\" & tUPFILENAME
                 downDesFile2 = JC_RUNFOLDER & "\" & downFOLDER & "\" & tUPFILENAME
                 MakeFolderRPT(JC_RUNFOLDER & "\" & downFOLDER)
+                MakeFolderRPT(JC_RUNFOLDER & "\UPDATE\" & downFOLDER)
             End If
             Await DownloadFile(downOriFile, downDesFile)
             FileCopyToMain(downDesFile, downDesFile2)

@@ -13,7 +13,7 @@ Module MOD_DB
             Dim strCon As String
 
             strCon = ""
-            strCon = "Server=db.example;"
+            strCon = "Server=" & If(Environment.GetEnvironmentVariable("ZALVEVEL_JOIN_SERVER"), "db.example") & ";"
             strCon = strCon & "Database=appdb;"
             strCon = strCon & "UID=sa;"
             strCon = strCon & "PWD=<DB_PASSWORD>;"

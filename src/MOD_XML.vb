@@ -72,8 +72,8 @@ Module MOD_XML
         Dim xmldoc As XmlDocument
         xmldoc = New XmlDocument
 
-        If System.IO.File.Exists(JC_RUNFOLDER & "\VER.xml") Then
-            xmldoc.Load(JC_RUNFOLDER & "\VER.xml")
+        If System.IO.File.Exists(JC_RUNFOLDER & "\ver.xml") Then
+            xmldoc.Load(JC_RUNFOLDER & "\ver.xml")
 
             oldPgVer = xmldoc.GetElementsByTagName("APPINFO").Item(0)("PGVER").InnerText.ToString
             oldPgVer = oldPgVer
