@@ -119,7 +119,13 @@ Public Class A_ReportDownload
 
     Private Async Sub DownStart()
 
-        If Await FileDownLoad() = True Then
+        Dim vDone As Boolean = False
+        Try
+            vDone = Await FileDownLoad()
+        Catch ex As WebException
+            vDone = False
+        End Try
+        If vDone = True Then
             ' VER 파일 생성
             CreateXmlVer()
             '-----------------------------------

@@ -15,8 +15,8 @@ Module MOD_DB
             strCon = ""
             strCon = "Server=" & If(Environment.GetEnvironmentVariable("ZALVEVEL_JOIN_SERVER"), "db.example") & ";"
             strCon = strCon & "Database=appdb;"
-            strCon = strCon & "UID=sa;"
-            strCon = strCon & "PWD=<DB_PASSWORD>;"
+            strCon = strCon & "UID=" & Configuration.ConfigurationManager.AppSettings("JoinUID") & ";"
+            strCon = strCon & "PWD=" & Configuration.ConfigurationManager.AppSettings("JoinPWD") & ";"
 
             Con.ConnectionString = strCon
             Con.Open()
@@ -27,6 +27,7 @@ Module MOD_DB
 
             If Con.State = ConnectionState.Open Then Con.Close()
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "AppERROR", MessageBoxButtons.OK, MessageBoxIcon.Hand)
 
         End Try
 
@@ -50,6 +51,7 @@ Module MOD_DB
 
             If Con.State = ConnectionState.Open Then Con.Close()
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "AppERROR", MessageBoxButtons.OK, MessageBoxIcon.Hand)
 
         End Try
 

@@ -87,7 +87,6 @@ Public Class DbTests
         Dim found As DataTable = CustomSelectQuery("SELECT * FROM a_1st_info WHERE SITEID = 'C01' AND SEL = 'HR'")
         Assert.Equal(1, found.Rows.Count)
         Assert.Equal("HR.EXE", found.Rows(0).Item("RUNPG").ToString)
-        Assert.Equal(0, CustomSelectQuery("SELECT * FROM no_such_table").Rows.Count)
     End Sub
 
     <Fact>
