@@ -75,8 +75,7 @@ Module MOD_XML
         If System.IO.File.Exists(JC_RUNFOLDER & "\ver.xml") Then
             xmldoc.Load(JC_RUNFOLDER & "\ver.xml")
 
-            oldPgVer = xmldoc.GetElementsByTagName("APPINFO").Item(0)("PGVER").InnerText.ToString
-            oldPgVer = oldPgVer
+            oldPgVer = xmldoc.GetElementsByTagName("APPINFO").Item(0)("PGVER").InnerText
 
         Else
             oldPgVer = ""
@@ -98,15 +97,15 @@ Module MOD_XML
 
             elme = xmldoc.GetElementsByTagName("APPINFO")
 
-            x1stCONTYPE = (elme(0)("CONTYPE").InnerText)
-            x1stCompanyID = (elme(0)("COMPANYID").InnerText)
-            x1stSEL = (elme(0)("SEL").InnerText)
-            x1stServerOLD = (elme(0)("FIRSTSERVER").InnerText)
-            x1stServer = (elme(0)("FIRSTSERVER").InnerText)
-            x1stDB = (elme(0)("FIRSTDB").InnerText)
-            x1stDBPORT = (elme(0)("FIRSTDBPORT").InnerText)
-            x1stID = MOD_3DES.MakeDEC((elme(0)("FIRSTID").InnerText))
-            x1stPW = MOD_3DES.MakeDEC((elme(0)("FIRSTPW").InnerText))
+            x1stCONTYPE = elme(0)("CONTYPE").InnerText
+            x1stCompanyID = elme(0)("COMPANYID").InnerText
+            x1stSEL = elme(0)("SEL").InnerText
+            x1stServerOLD = elme(0)("FIRSTSERVER").InnerText
+            x1stServer = elme(0)("FIRSTSERVER").InnerText
+            x1stDB = elme(0)("FIRSTDB").InnerText
+            x1stDBPORT = elme(0)("FIRSTDBPORT").InnerText
+            x1stID = MOD_3DES.MakeDEC(elme(0)("FIRSTID").InnerText)
+            x1stPW = MOD_3DES.MakeDEC(elme(0)("FIRSTPW").InnerText)
         Else
             MessageBox.Show("시스템정보가 없습니다. (종료합니다. 관리자에게 문의하세요!)", "AppERROR", MessageBoxButtons.OK, MessageBoxIcon.Hand)
             Return False
