@@ -2,21 +2,16 @@ Module MOD_3DES
     Public Const Pass3DES As String = "<3DES_PASSPHRASE>"
 
     Function MakeENC(tTEXT As String) As String
-        Dim retData As String = ""
-        Dim strPASS As String = Pass3DES
-        Dim tdes As New Class_3DES(strPASS)
+        Dim tdes As New Class_3DES(Pass3DES)
 
-        retData = tdes.EncryptData(tTEXT)
-        Return retData
+        Return tdes.EncryptData(tTEXT)
     End Function
 
     Function MakeDEC(tTEXT As String) As String
         Dim retData As String = ""
-        Dim strTEXT As String = tTEXT
-        Dim strPASS As String = Pass3DES
-        Dim tdes As New Class_3DES(strPASS)
+        Dim tdes As New Class_3DES(Pass3DES)
         Try
-            retData = tdes.DecryptData(strTEXT)
+            retData = tdes.DecryptData(tTEXT)
         Catch ex As System.Security.Cryptography.CryptographicException
             retData = ""
         End Try
