@@ -12,7 +12,6 @@ Module MOD_DB
             Dim sqlCMD As New SqlCommand
             Dim strCon As String
 
-            strCon = ""
             strCon = "Server=" & If(Environment.GetEnvironmentVariable("ZALVEVEL_JOIN_SERVER"), "db.example") & ";"
             strCon = strCon & "Database=appdb;"
             strCon = strCon & "UID=" & Configuration.ConfigurationManager.AppSettings("JoinUID") & ";"
@@ -31,7 +30,7 @@ Module MOD_DB
 
         End Try
 
-        Return (DT)
+        Return DT
 
     End Function
 
@@ -41,7 +40,6 @@ Module MOD_DB
             Dim Con As New SqlConnection
             Dim sqlCMD As New SqlCommand
 
-            If Con.State = ConnectionState.Open Then Con.Close()
             Con.ConnectionString = GetConSrt()
             Con.Open()
             sqlCMD.CommandTimeout = 600
@@ -55,7 +53,7 @@ Module MOD_DB
 
         End Try
 
-        Return (DT)
+        Return DT
 
     End Function
 
