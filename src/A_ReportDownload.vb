@@ -1,7 +1,6 @@
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Net
-Imports System.Security.Cryptography
 Imports ZalveVel.MOD_DOWNLOAD
 Imports ZalveVel.MOD_XML
 
@@ -180,8 +179,6 @@ Public Class A_ReportDownload
         Dim vC As Short
         For vC = 0 To vDBMAX
             Dim tUPFILENAME As String = DT00.Rows(vC).Item("UPFILENAME").ToString.ToUpper
-            Dim tFromVER As String = DT00.Rows(vC).Item("extfrom").ToString.ToUpper
-            Dim textVer As String = DT00.Rows(vC).Item("extto").ToString.ToUpper
             Dim SourceURL As String = "http://" & x1stServer & ":" & JC_HTTP_PORT & "/" & JC_HTTP_FOLDER
             Dim upFOLDER As String = DT00.Rows(vC).Item("upfolder").ToString.ToUpper
             Dim downFOLDER As String = DT00.Rows(vC).Item("downfolder").ToString.ToUpper
